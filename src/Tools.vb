@@ -96,7 +96,7 @@ Public Class Tools
         Next
         Return dt
     End Function
-    Private Shared Sub FillData(ByVal Propiedades() As System.Reflection.PropertyInfo, ByRef dt As DataTable, ByVal obj)
+    Private Shared Sub FillData(ByVal Propiedades() As System.Reflection.PropertyInfo, ByRef dt As DataTable, ByVal obj As Object)
         Dim Fila As DataRow = dt.NewRow
         For Each prop As System.Reflection.PropertyInfo In Propiedades
             Fila(prop.Name) = prop.GetValue(obj, Nothing)
@@ -373,7 +373,7 @@ Public Class Tools
         Next
         Return Local.ToLower()
     End Function
-    Private Shared Function Valor(ByVal dr As DataRow, ByVal campo As String, ByVal valorDefault) As Object
+    Private Shared Function Valor(ByVal dr As DataRow, ByVal campo As String, ByVal valorDefault As Object) As Object
         Try
             Return IIf(IsDBNull(dr(campo)), valorDefault, dr(campo))
         Catch ex As Exception
