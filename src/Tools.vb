@@ -50,7 +50,7 @@ Public Class Tools
         For Each Prop As System.Reflection.PropertyInfo In propiedades
             Dim tipo As Type = Prop.PropertyType
             If tipo Is GetType(Decimal) Then
-                Prop.SetValue(Clase, Valor(dr, Prop.Name, 0), Nothing)
+                Prop.SetValue(Clase, Valor(dr, Prop.Name, 0D), Nothing)
             ElseIf tipo Is GetType(String) Then
                 Prop.SetValue(Clase, Valor(dr, Prop.Name, ""), Nothing)
             ElseIf tipo Is GetType(DateTime) Then
