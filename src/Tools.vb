@@ -116,7 +116,7 @@ Public Class Tools
         Try
             Dim DS As New DataSet
             Dim byt() As Byte
-            byt = System.Text.Encoding.ASCII.GetBytes(StrXML)
+            byt = System.Text.Encoding.UTF8.GetBytes(StrXML)
             txt = New MemoryStream(byt)
             DS.ReadXml(txt)
             DT = DS.Tables(index)
@@ -184,16 +184,19 @@ Public Class Tools
         Dim num As Integer = rnd.Next(1, 999999)
         ImgFile = System.AppDomain.CurrentDomain.BaseDirectory + "\" + Format(Now, "yyyyMMddhhmmss") & num
         FS = New FileStream(ImgFile, FileMode.OpenOrCreate, FileAccess.ReadWrite)
-        img.Save(FS, System.Drawing.Imaging.ImageFormat.Png)
-        FS.Position = 0
-        FileLength = CInt(FS.Length)
-        ReDim mArrImageBytes(FileLength - 1)
-        FS.Read(mArrImageBytes, 0, FileLength)
-        FS.Close()
+        Try
+            img.Save(FS, System.Drawing.Imaging.ImageFormat.Png)
+            FS.Position = 0
+            FileLength = CInt(FS.Length)
+            ReDim mArrImageBytes(FileLength - 1)
+            FS.Read(mArrImageBytes, 0, FileLength)
+        Finally
+            FS.Close()
 
-        If System.IO.File.Exists(ImgFile) Then
-            System.IO.File.Delete(ImgFile)
-        End If
+            If System.IO.File.Exists(ImgFile) Then
+                System.IO.File.Delete(ImgFile)
+            End If
+        End Try
 
         Return mArrImageBytes
     End Function
@@ -240,7 +243,7 @@ Public Class Tools
         Dim OArchivo As FileStream
         Dim fs As New FileInfo(Archivo)
         Dim sha As SH.SHA256 = SH.SHA256.Create() 'extancia para utilizar el sha256
-        OArchivo = fs.Open(FileMode.Open)
+        OArchivo = fs.Open(FileMode.Open, FileAccess.Read, FileShare.Read)
         OArchivo.Position = 0
         Dim Hash As Byte() = sha.ComputeHash(OArchivo)
         OArchivo.Close()
@@ -326,7 +329,7 @@ Public Class Tools
         While Encontrado = False
             Dim Server As String = UrlServicio(Servers)
             Dim Url As String
-            If Not RepetidosEncontrados.Count = Servers.Length Then
+            If Not RepetidosEncontrados.Count = Servers.Distinct().Count() Then
                 While RepetidosEncontrados.Contains(Server) = True
                     Server = UrlServicio(Servers)
                 End While
@@ -337,6 +340,7 @@ Public Class Tools
                         Encontrado = True
                         Return True
                     End If
+                    RepetidosEncontrados.Add(Server)
                 Catch ex As Exception
                     RepetidosEncontrados.Add(Server)
                     Encontrado = False

@@ -11,10 +11,12 @@ Public Class Persona
 End Class
 
 ' The caller's SOAP proxy as ValidaServicios sees it, late bound: Url and EstaActivo.
+' A server named "inactivo..." answers False, any other but Vivo throws.
 Public Class ServicioFalso
     Public Vivo As String
     Public Property Url As String
     Public Function EstaActivo() As Boolean
+        If Url.StartsWith("http://inactivo") Then Return False
         If Url <> "http://" & Vivo & "/Servicio.asmx" Then Throw New System.Net.WebException("no responde")
         Return True
     End Function
@@ -86,6 +88,7 @@ Public Class ToolsTests
         Dim dt As DataTable = Tools.Tools.XmltoDT("<raiz><a><x>1</x></a><b><y>2</y></b><b><y>3</y></b></raiz>", 1)
         Assert.Equal("b", dt.TableName)
         Assert.Equal("3", dt.Rows(1)("y"))
+        Assert.Equal("Año ñu é", Tools.Tools.XmltoDT("<raiz><a><x>Año ñu é</x></a></raiz>", 0).Rows(0)("x"))
         Dim vacia As DataTable = Tools.Tools.XmltoDT("no es xml", 0)
         Assert.Equal(0, vacia.Columns.Count)
         Assert.Equal(0, vacia.Rows.Count)
@@ -135,6 +138,9 @@ Public Class ToolsTests
         Tools.Tools.ConstruyeArchivo(ruta, System.Text.Encoding.ASCII.GetBytes("abc"))
         Assert.Equal(New Byte() {97, 98, 99}, Tools.Tools.ConvertirABytes(ruta))
         Assert.Equal("ungWv48Bz+pBQUDeXa4iI7ADYaOWF3qctBD/YfIAFa0=", Tools.Tools.ObtenerCheckSum_SHA256_Base64(ruta))
+        Using abierto As New FileStream(ruta, FileMode.Open, FileAccess.Read, FileShare.Read)
+            Assert.Equal("ungWv48Bz+pBQUDeXa4iI7ADYaOWF3qctBD/YfIAFa0=", Tools.Tools.ObtenerCheckSum_SHA256_Base64(ruta))
+        End Using
         File.Delete(ruta)
     End Sub
 
@@ -164,4 +170,17 @@ Public Class ToolsTests
         Assert.Equal("http://vivo:8080/Servicio.asmx", ws.Url)
         Assert.False(Tools.Tools.ValidaServicios(ws, "/Servicio.asmx", "muerto:1", "muerto:2"))
     End Sub
+
+    <Fact>
+    Public Sub ValidaServicios_FalseWhenAllAnswerInactive_OrRepeatedAddressesThrow()
+        Assert.False(ValidaAPlazo(New ServicioFalso, "inactivo:1", "inactivo:2"))
+        Assert.False(ValidaAPlazo(New ServicioFalso, "muerto:1", "muerto:1"))
+    End Sub
+
+    ' Fails, not hangs, when ValidaServicios never returns.
+    Private Shared Function ValidaAPlazo(ws As Object, ParamArray servers() As String) As Boolean
+        Dim t As Task(Of Boolean) = Task.Run(Function() Tools.Tools.ValidaServicios(ws, "/Servicio.asmx", servers))
+        Assert.True(t.Wait(10000), "ValidaServicios no termina")
+        Return t.Result
+    End Function
 End Class
