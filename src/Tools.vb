@@ -241,9 +241,9 @@ Public Class Tools
     ''' <remarks>20120224 - Función creada | 20141112 - Se cambia la forma de encriptar para ISO y el Formato correcto de nombre de funciones.</remarks>
     Public Shared Function ObtenerCheckSum_SHA256_Base64(ByVal Archivo As String) As String
         Dim OArchivo As FileStream
-        Dim fs As New FileInfo(Archivo)
+        Dim InfoArchivo As New FileInfo(Archivo)
         Dim sha As SH.SHA256 = SH.SHA256.Create() 'extancia para utilizar el sha256
-        OArchivo = fs.Open(FileMode.Open, FileAccess.Read, FileShare.Read)
+        OArchivo = InfoArchivo.Open(FileMode.Open, FileAccess.Read, FileShare.Read)
         OArchivo.Position = 0
         Dim Hash As Byte() = sha.ComputeHash(OArchivo)
         OArchivo.Close()
@@ -257,10 +257,10 @@ Public Class Tools
     ''' <remarks>20111021 - Clase creada | 20141112 - Formato correcto de las funciones.</remarks>
     Public Shared Function ConvertirABytes(ByVal pathSource As String) As Byte()
         Using sourceFile As New FileStream(pathSource, FileMode.Open, FileAccess.Read)
-            Dim pages(sourceFile.Length - 1) As Byte
-            sourceFile.Read(pages, 0, sourceFile.Length)
+            Dim bytes(sourceFile.Length - 1) As Byte
+            sourceFile.Read(bytes, 0, sourceFile.Length)
             sourceFile.Close()
-            Return pages
+            Return bytes
         End Using
     End Function
     ''' <summary>
