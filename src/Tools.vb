@@ -165,11 +165,9 @@ Public Class Tools
     ''' <remarks>20120113 - Creación |
     ''' 20121105 Se quita el DocumentElement para todos los metodos en el que se usa esta función</remarks>
     Public Shared Function DTtoXML(ByVal dt As DataTable) As String
-        Dim XML_Result As String
         Dim writer As New StringWriter()
         dt.WriteXml(writer, XmlWriteMode.IgnoreSchema) 'cambio importante para evitar el envio del esquema del XML
-        XML_Result = writer.ToString
-        Return XML_Result.Replace("<DocumentElement>", "").Replace("</DocumentElement>", "")
+        Return writer.ToString.Replace("<DocumentElement>", "").Replace("</DocumentElement>", "")
     End Function
     ''' <summary>
     ''' Convierte un objeto de tipo Image a un Arreglo de bytes
@@ -270,9 +268,8 @@ Public Class Tools
     ''' <param name="bytes">Arreglo de bytes</param>
     ''' <remarks>20140314 - Creación</remarks>
     Public Shared Sub ConstruyeArchivo(ByVal FileName As String, ByVal bytes As Byte())
-        Dim tam As Integer = bytes.Length()
         Using fileStream As New FileStream(FileName, FileMode.Create, FileAccess.Write)
-            fileStream.Write(bytes, 0, tam)
+            fileStream.Write(bytes, 0, bytes.Length)
             fileStream.Close()
         End Using
     End Sub
